@@ -1,0 +1,61 @@
+Namespace MyTools
+Public Class oFile
+    '屬性
+    Private m_FileName As String
+    Public Property FileName() As String
+        Get
+            Return m_FileName
+        End Get
+        Set(ByVal value As String)
+            m_FileName = value
+        End Set
+    End Property
+
+    Private m_Path As String
+    Public Property Path() As String
+        Get
+            Return m_Path
+        End Get
+        Set(ByVal value As String)
+            m_Path = value
+        End Set
+    End Property
+
+    Private m_Exten As String
+    Public Property Exten() As String
+        Get
+            Return m_Exten
+        End Get
+        Set(ByVal value As String)
+            m_Exten = value
+        End Set
+    End Property
+
+    Public ReadOnly Property FullFileName() As String
+        Get
+            ' Rebuilds the full name with a backslash before the file name and a dot before the
+            ' extension.
+            Return m_Path & "\" & m_FileName & "." & m_Exten
+        End Get
+    End Property
+
+    Public Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' The path is everything before the last backslash, and the extension is the part after the
+    ''' first dot: C:\d\x.txt gives C:\d, x and txt. A name with no dot throws
+    ''' IndexOutOfRangeException.
+    ''' </summary>
+    Public Sub New(ByVal thisFullFileName As String)
+        Dim k = Split(thisFullFileName, "\")
+        Dim fileNameAndExten = k(k.Length - 1)
+
+        Dim i = Split(fileNameAndExten, ".")
+        m_Exten = i(1)
+        m_FileName = Replace(fileNameAndExten, "." & m_Exten, "")
+        m_Path = Replace(thisFullFileName, "\" & fileNameAndExten, "")
+    End Sub
+
+End Class
+End Namespace
