@@ -3,12 +3,10 @@ Public Class BooleanTool
 
     Public Shared Function BooleanToString(ByVal parVal As Boolean) As String
         If parVal = True Then
-            If parVal = True Then
-                Return "1"
-            End If
-            If parVal = False Then
-                Return "2"
-            End If
+            Return "1"
+        End If
+        If parVal = False Then
+            Return "2"
         End If
         Return ""
     End Function

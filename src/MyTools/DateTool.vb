@@ -48,7 +48,7 @@ Public Class DateTool
                                 Optional ByVal parFoceUseMyDateFormateType As Boolean = False) As String
 
         If Not parFoceUseMyDateFormateType OrElse parTimeFormatType = TimeFormatType.DefaultFormat Then
-            parTimeFormatType = ChkDateFormatType(parTimeFormatType)
+            parTimeFormatType = ChkTimeFormatType(parTimeFormatType)
         End If
         ' Unparseable input returns an empty string.
         If (IsDate(parDateTime)) Then

@@ -45,7 +45,7 @@ Public Class PCTool
                                  Optional ByVal parMaxLevel As Integer = 2, _
                                  Optional ByVal parCurrentLevel As Integer = 0, _
                                  Optional ByRef parTxt As String = Nothing, _
-                                 Optional ByVal parSplitFlag As String = "vbCrLF") As String
+                                 Optional ByVal parSplitFlag As String = vbCrLf) As String
 
         Dim strTXT As String = ""
 
@@ -113,7 +113,7 @@ Public Class PCTool
                                  Optional ByVal parMaxLevel As Integer = 0, _
                                  Optional ByVal parCurrentLevel As Integer = 0, _
                                  Optional ByRef parTxt As String = Nothing, _
-                                 Optional ByVal parSplitFlag As String = "vbCrLF") As String
+                                 Optional ByVal parSplitFlag As String = vbCrLf) As String
 
         Dim strTXT As String = ""
 
@@ -175,7 +175,7 @@ Public Class PCTool
     ''' <param name="Str_ProcessName">程序名稱,例記事本程序,檢查程序名稱是否為notepad</param> 
     ''' ----------------------------------------------------------------------------- 
     Public Shared Sub KillProcess(ByVal Str_ProcessName As String)
-        Dim Arr_Process() As Process
+        Dim Arr_Process() As Process = Process.GetProcesses
         Dim Process_Tmp As Process = Nothing
         Try
             For Each Process_Tmp In Arr_Process
