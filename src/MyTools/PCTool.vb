@@ -217,12 +217,12 @@ Public Class PCTool
         ' block the child process.
         GetClientMacAddr = strProcessResult.StandardOutput.ReadToEnd
         strProcessResult.WaitForExit()
-        GetClientMacAddr = GetClientMacAddr.Replace("\r", "").Replace("\n", "").Replace("\t", "")
+        GetClientMacAddr = GetClientMacAddr.Replace(vbCr, "").Replace(vbLf, "").Replace(vbTab, "")
 
-        Dim objRegex As Regex = New Regex("Mac[ ]{0,}Address[ ]{0,}=[ ]{0,}(?<key>((.)*?)) __MAC")
+        Dim objRegex As Regex = New Regex("MAC[ ]{0,}Address[ ]{0,}=[ ]{0,}(?<key>((.)*?)) __MAC")
         ' The marker gives the lazy capture a fixed end, so it takes everything after "Address ="
         ' up to a space placed just before the marker.
-        Dim m As Match = objRegex.Match(GetClientMacAddr + "__MAC")
+        Dim m As Match = objRegex.Match(GetClientMacAddr + " __MAC")
         If (m.Success) Then
             Return m.Groups("key").Value
         Else
