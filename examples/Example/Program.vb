@@ -1,8 +1,13 @@
 ''' <summary>
-''' Shows a few of the library's jobs.
+''' Shows a few of the library's jobs; given the argument "options", opens the Options dialog
+''' as its host would.
 ''' </summary>
 Module Program
     Sub Main(ByVal args As String())
+        If args.Length > 0 AndAlso args(0) = "options" Then
+            Call New Options().ShowDialog()
+            Return
+        End If
         Console.WriteLine("Minguo date of 2024/03/05: " & DateTool.WDateToCDate("2024/03/05"))
         Console.WriteLine("Western date of 113/3/5:   " & DateTool.CDateToWDate("113/3/5"))
         Console.WriteLine("Last day of February 113:  " & DateTool.GetMonthFinishDate(113, 2))
