@@ -4,7 +4,6 @@ Namespace MyTools
 ''' </summary>
 <Flags()> _
 Public Enum Permissions
-    None = 0
     Create = 1
     Read = 2
     Update = 4
