@@ -52,14 +52,28 @@ Public Class DateTool
         End If
         ' Unparseable input returns an empty string.
         If (IsDate(parDateTime)) Then
+            Dim s_time As String
             Select Case parTimeFormatType
                 Case TimeFormatType.Twelve
                     ' "hh" has no AM/PM marker, so morning and afternoon hours print the same.
-                    Return CStr(Format(CDate(parDateTime), "hh:mm:ss"))
+                    s_time = CStr(Format(CDate(parDateTime), "hh:mm:ss"))
 
                 Case Else
-                    Return CStr(Format(CDate(parDateTime), "HH:mm:ss"))
+                    s_time = CStr(Format(CDate(parDateTime), "HH:mm:ss"))
 
+            End Select
+            ' The colons give way to the chosen separator; ChtChar writes 時, 分 and 秒 after the parts.
+            Select Case parSplitSymbol
+                Case TimeSplitSymbol.Dash
+                    Return s_time.Replace(":", "-")
+                Case TimeSplitSymbol.Dot
+                    Return s_time.Replace(":", ".")
+                Case TimeSplitSymbol.ChtChar
+                    Return Replace(Replace(s_time, ":", "時", 1, 1), ":", "分") & "秒"
+                Case TimeSplitSymbol.None
+                    Return s_time.Replace(":", "")
+                Case Else
+                    Return s_time
             End Select
 
         Else
@@ -249,6 +263,12 @@ Public Class DateTool
                 Return ""
             End If
             Try
+                ' A time after the date, as in "112/07/09 20:45:59", is formatted by parTimeFormat
+                ' and written after the Western date.
+                If InStr(Trim(pre_value), " ") > 0 Then
+                    time_value = " " & Format(CDate(Mid(Trim(pre_value), InStr(Trim(pre_value), " ") + 1)), IIf(parTimeFormat = TimeFormatType.Twelve, "hh:mm:ss", "HH:mm:ss"))
+                    pre_value = Left(Trim(pre_value), InStr(Trim(pre_value), " ") - 1)
+                End If
                 If pre_value.IndexOf("/") > 0 Then
                     date_part = pre_value.Split("/")
                     If Val(date_part(0)) > 1000 Then
@@ -269,6 +289,7 @@ Public Class DateTool
                             Case DateSplitSymbol.None
                                 date_value = date_part(0) + 1911 & Right("0" & date_part(1), 2) & Right("0" & date_part(2), 2)
                         End Select
+                        date_value = date_value & time_value
                     Else
                         date_value = ""
 
@@ -330,10 +351,11 @@ Public Class DateTool
 
         Select Case parDateFormatType
             Case DateFormatType.ChineseFormat
-                ' Chinese output converts the built date to "113/03/01". Western output returns it
-                ' unchanged.
-                s_date = WDateToCDate(s_date)
+                ' Chinese output converts the built date to "113/03/01", Western output keeps the
+                ' Western year; both take the chosen separator.
+                s_date = WDateToCDate(s_date, parSplitSymbol)
             Case DateFormatType.WesternFormat
+                s_date = CDateToWDate(s_date, parSplitSymbol)
 
         End Select
 
@@ -366,8 +388,9 @@ Public Class DateTool
         Select Case parDateFormatType
             Case DateFormatType.ChineseFormat
                 ' Chinese output for March 2024 is "113/03/31".
-                s_date = WDateToCDate(s_date)
+                s_date = WDateToCDate(s_date, parSplitSymbol)
             Case DateFormatType.WesternFormat
+                s_date = CDateToWDate(s_date, parSplitSymbol)
 
         End Select
 
@@ -376,7 +399,7 @@ Public Class DateTool
     End Function
 
     Public Shared Function GetWestSysDateTime(Optional ByVal parTimeFormat As TimeFormatType = TimeFormatType.TwentyFour) As String
-        Dim s_dateTime As String = Format(System.DateTime.Now, "yyyy/MM/dd HH:mm:ss")
+        Dim s_dateTime As String = Format(System.DateTime.Now, IIf(parTimeFormat = TimeFormatType.Twelve, "yyyy/MM/dd hh:mm:ss", "yyyy/MM/dd HH:mm:ss"))
         Return s_dateTime
     End Function
 

@@ -31,7 +31,9 @@ Public Class ModelHelper(Of T As {New})
   ''' <returns></returns>
   ''' <remarks></remarks>
   Private Shared Function GetDefaultValue(ByVal obj As Object, ByVal targetType As Type) As Object
-    If obj IsNot Nothing Then
+    If IsDBNull(obj) Then
+      obj = Nothing
+    ElseIf obj IsNot Nothing Then
       obj = Convert.ChangeType(obj, targetType)
     End If
     Return obj

@@ -138,7 +138,9 @@ Public Class NumTool
                 Else
                     C_number = C_number & ChineseNumberA(C)
                 End If
-
+            ElseIf A > 0 Then
+                ' A whole hundred writes both zeros: 100 gives 一○○.
+                C_number = C_number & ChineseNumberA(B) & ChineseNumberA(C)
             End If
         Else
             If C <> 0 Then
@@ -182,8 +184,12 @@ Public Class NumTool
                 End If
             Next i
             ' An upper part that ends in zero has its 零 replaced by 萬: 100000 gives 壹拾零, then 壹拾萬.
-            If Right(tempNum, 1) = "零" Then tempNum = Left(tempNum, Len(tempNum) - 1) & "萬"
-            zeroFl = False
+            ' Where the whole 萬 group is zero, as in 100001234, no 萬 is written and that 零 leads
+            ' into the last four digits: 壹億零壹仟貳佰參拾肆元.
+            If Val(Right(Left(longNum, tempIndex - 4), 4)) > 0 Then
+                If Right(tempNum, 1) = "零" Then tempNum = Left(tempNum, Len(tempNum) - 1) & "萬"
+                zeroFl = False
+            End If
             For i = tempIndex - 4 + 1 To tempIndex
                 If Mid(longNum, i, 1) = 0 Then
                     If zeroFl Then
@@ -276,7 +282,7 @@ Public Class NumTool
         ' Steps through multiples of the larger number until the smaller one divides it, stopping
         ' at the product. For 4 and 6 it tries 6, then 12.
         C = BigNumber
-        While C < parA * parB
+        While C < CLng(parA) * parB
             If C Mod SmallNumber = 0 Then
                 Exit While
             End If

@@ -71,6 +71,9 @@ Public Class DataToolTests
         Dim p = ModelHelper(Of Person).ConvertModel(dt.Rows(0))
         Assert.Equal("Bob", p.Name)
         Assert.Equal(41, p.Age)
+        Dim empty = ModelHelper(Of Person).ConvertModel(Table("P", "Name,Age:i", New Object() {DBNull.Value, DBNull.Value}).Rows(0))
+        Assert.Null(empty.Name)
+        Assert.Equal(0, empty.Age)
         Dim missing = Table("P", "Name", New Object() {"Bob"})
         Assert.Throws(Of ArgumentException)(Function() ModelHelper(Of Person).ConvertModel(missing.Rows(0)))
     End Sub

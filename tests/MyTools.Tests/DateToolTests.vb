@@ -28,6 +28,8 @@ Public Class DateToolTests
         Assert.Equal("", DateTool.CDateToWDate("113/3"))
         Assert.Equal("20240305", DateTool.CDateTimeToWDateTime("113.3.5", DateTool.DateSplitSymbol.None))
         Assert.Equal("", DateTool.CDateTimeToWDateTime("abc/3/5"))
+        Assert.Equal("2023/07/09 20:45:59", DateTool.CDateTimeToWDateTime("112/07/09 20:45:59"))
+        Assert.Equal("2023/07/09 08:05:03", DateTool.CDateTimeToWDateTime("112-7-9 20:05:03", , DateTool.TimeFormatType.Twelve))
     End Sub
 
     <Fact>
@@ -38,6 +40,8 @@ Public Class DateToolTests
         Assert.Equal("02:30:00", DateTool.TimeFormat("2024/03/05 14:30:00", , DateTool.TimeFormatType.DefaultFormat))
         Assert.Equal("14:30:00", DateTool.TimeFormat("2024/03/05 14:30:00"))
         Assert.Equal("", DateTool.TimeFormat("later"))
+        Assert.Equal("14.30.09", DateTool.TimeFormat("2024/03/05 14:30:09", DateTool.TimeSplitSymbol.Dot))
+        Assert.Equal("14時30分09秒", DateTool.TimeFormat("2024/03/05 14:30:09", DateTool.TimeSplitSymbol.ChtChar))
     End Sub
 
     <Fact>
@@ -50,6 +54,8 @@ Public Class DateToolTests
     Public Sub MonthStartAndFinish()
         Assert.Equal("113/02/01", DateTool.GetMonthStarDate(113, 2))
         Assert.Equal("2024/02/01", DateTool.GetMonthStarDate(2024, 2, , DateTool.DateFormatType.WesternFormat))
+        Assert.Equal("113-02-01", DateTool.GetMonthStarDate(113, 2, DateTool.DateSplitSymbol.Dash))
+        Assert.Equal("2024.02.29", DateTool.GetMonthFinishDate(2024, 2, DateTool.DateSplitSymbol.Dot, DateTool.DateFormatType.WesternFormat))
         Assert.Equal("113/02/29", DateTool.GetMonthFinishDate(2024, 2))
         Assert.Equal("2023/02/28", DateTool.GetMonthFinishDate(112, 2, , DateTool.DateFormatType.WesternFormat))
         Assert.Throws(Of ArgumentOutOfRangeException)(Function() DateTool.GetMonthFinishDate(2024, 13))
@@ -63,6 +69,9 @@ Public Class DateToolTests
         Assert.Matches("^\d{3}/\d\d/\d\d \d\d:\d\d:\d\d$", DateTool.GetChtSysDateTime())
         Assert.Matches("^\d{3}/\d\d/\d\d ", DateTool.GetSysDateTime())
         Assert.Matches("^\d{4}/\d\d/\d\d ", DateTool.GetSysDateTime(, DateTool.DateFormatType.WesternFormat))
+        Dim hourBefore As String = Format(Now, "hh")
+        Dim twelve As String = DateTool.GetWestSysDateTime(DateTool.TimeFormatType.Twelve)
+        Assert.Contains(twelve.Substring(11, 2), {hourBefore, Format(Now, "hh")})
     End Sub
 
 End Class

@@ -18,6 +18,7 @@ Public Class NumToolTests
         Assert.Equal("", NumTool.WNumToCNum(0))
         Assert.Equal("一一十三", NumTool.WNumToChineseYear(113))
         Assert.Equal("八十八", NumTool.WNumToChineseYear(88))
+        Assert.Equal("一○○", NumTool.WNumToChineseYear(100))
     End Sub
 
     <Fact>
@@ -26,6 +27,9 @@ Public Class NumToolTests
         Assert.Equal("壹佰貳拾參元", NumTool.WNumToChtNum(123))
         Assert.Equal("壹拾萬元", NumTool.WNumToChtNum(100000))
         Assert.Equal("玖億捌仟柒佰陸拾伍萬肆仟參佰貳拾壹元", NumTool.WNumToChtNum(987654321))
+        Assert.Equal("壹億元", NumTool.WNumToChtNum(100000000))
+        Assert.Equal("壹億零壹仟貳佰參拾肆元", NumTool.WNumToChtNum(100001234))
+        Assert.Equal("壹億零伍萬元", NumTool.WNumToChtNum(100050000))
     End Sub
 
     <Fact>
@@ -43,6 +47,7 @@ Public Class NumToolTests
         Assert.Throws(Of DivideByZeroException)(Function() NumTool.GreatestCommonDivisor(3, 0))
         Assert.Equal(12, NumTool.LeastCommonMultiple(4, 6))
         Assert.Equal(35, NumTool.LeastCommonMultiple(5, 7))
+        Assert.Equal(100000, NumTool.LeastCommonMultiple(100000, 50000))
     End Sub
 
     <Fact>
