@@ -549,7 +549,7 @@ namespace MyTools
 						Tooltip = node.SelectSingleNode("Tooltip").InnerText;
 						LPath = node.SelectSingleNode("LargeIconPath").InnerText;
 						// This bitmap only tests whether the path loads. On failure a bare name
-						// without ".png", such as "save", becomes mcpath + @"Icons\save.png" if
+						// without ".png", such as "save", becomes save.png in mcpath's Icons folder if
 						// that file exists. Otherwise the path is left as is, and the Bitmap at
 						// the BuildIconListItem call throws.
 						try
@@ -560,9 +560,9 @@ namespace MyTools
 						{
 							if(LPath.IndexOf(".png") < 0)
 							{
-								if(System.IO.File.Exists(MyTools.mcpath + @"Icons\" + LPath + ".png"))
+								if(System.IO.File.Exists(System.IO.Path.Combine(MyTools.mcpath, "Icons", LPath + ".png")))
 								{
-									LPath = MyTools.mcpath + @"Icons\" + LPath + ".png";
+									LPath = System.IO.Path.Combine(MyTools.mcpath, "Icons", LPath + ".png");
 								}
 							}
 						}
@@ -575,9 +575,9 @@ namespace MyTools
 						{
 							if(SPath.IndexOf(".png") < 0)
 							{
-								if(System.IO.File.Exists(MyTools.mcpath + @"Icons\" + SPath + ".png"))
+								if(System.IO.File.Exists(System.IO.Path.Combine(MyTools.mcpath, "Icons", SPath + ".png")))
 								{
-									SPath = MyTools.mcpath + @"Icons\" + SPath + ".png";
+									SPath = System.IO.Path.Combine(MyTools.mcpath, "Icons", SPath + ".png");
 								}
 							}
 						}
@@ -863,9 +863,9 @@ namespace MyTools
 						// image stays.
 						if(editform.lpath.Text.IndexOf(".png") < 0)
 						{
-							if(System.IO.File.Exists(MyTools.mcpath + @"Icons\" + editform.lpath.Text + ".png"))
+							if(System.IO.File.Exists(System.IO.Path.Combine(MyTools.mcpath, "Icons", editform.lpath.Text + ".png")))
 							{
-								editform.lpath.Text = MyTools.mcpath + @"Icons\" + editform.lpath.Text + ".png";
+								editform.lpath.Text = System.IO.Path.Combine(MyTools.mcpath, "Icons", editform.lpath.Text + ".png");
 								licon = new Bitmap(editform.lpath.Text);
 								listView1.LargeImageList.Images[n] = licon;
 							}
@@ -881,9 +881,9 @@ namespace MyTools
 					{
 						if(editform.spath.Text.IndexOf(".png") < 0)
 						{
-							if(System.IO.File.Exists(MyTools.mcpath + @"Icons\" + editform.spath.Text + ".png"))
+							if(System.IO.File.Exists(System.IO.Path.Combine(MyTools.mcpath, "Icons", editform.spath.Text + ".png")))
 							{
-								editform.spath.Text = MyTools.mcpath + @"Icons\" + editform.spath.Text + ".png";
+								editform.spath.Text = System.IO.Path.Combine(MyTools.mcpath, "Icons", editform.spath.Text + ".png");
 								sicon = new Bitmap(editform.spath.Text);
 								listView1.SmallImageList.Images[n] = sicon;
 							}

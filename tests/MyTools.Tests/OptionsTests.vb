@@ -97,13 +97,22 @@ Public Class OptionsTests
         Assert.Equal(2, dialog.listView1.LargeImageList.Images.Count)
         Assert.True(dialog.listView1.Items(0).Selected)
         Dim file As String = Path.Combine(folder, "set.xml")
+        dialog.listView1.Items(1).SubItems(6).Text = "Not yet"
         SaveTo(file)
         Using reopened As New Options()
             reopened.Show()
             Assert.Equal(2, reopened.listView1.Items.Count)
-            Assert.Equal("Unwatched", reopened.listView1.Items(1).SubItems(6).Text)
+            Assert.Equal("Not yet", reopened.listView1.Items(1).SubItems(6).Text)
         End Using
         Assert.Equal(file, Configured())
+        ' Bare names stand for the images of the dialog's own Icons folder.
+        IO.File.WriteAllText(file, "<Collection><Icon Type=""Icon""><ID>0</ID><Name>Bare</Name><Command>Go</Command><Toolbar>Main</Toolbar>" &
+                             "<Tooltip></Tooltip><LargeIconPath>Default32</LargeIconPath><SmallIconPath>Default16</SmallIconPath></Icon></Collection>")
+        Using reopened As New Options()
+            reopened.Show()
+            Assert.Equal("Bare", reopened.listView1.Items(0).SubItems(0).Text)
+            Assert.Equal(1, reopened.listView1.SmallImageList.Images.Count)
+        End Using
     End Sub
 
     <Fact>
@@ -166,6 +175,14 @@ Public Class OptionsTests
             End Sub)
         Assert.Equal("Watched", dialog.listView1.Items(1).SubItems(5).Text)
         Assert.Equal("Watched or not", dialog.listView1.Items(1).SubItems(7).Text)
+        ClickAndAnswer("editToolStripMenuItem",
+            Sub(f)
+                Dim edit = CType(f, EditIcon)
+                edit.spath.Text = "Default16"
+                Press(edit, "OK")
+            End Sub)
+        Assert.Equal("Icon updated.", Message)
+        Assert.Equal("Default16", dialog.listView1.Items(1).SubItems(4).Text)
     End Sub
 
     <Fact>
@@ -254,9 +271,19 @@ Public Class OptionsTests
 
     <Fact>
     Public Sub ExitWithoutSaving()
+        Dim file As String = Path.Combine(folder, "kept.xml")
+        SaveTo(file)
+        Dim saved As String = IO.File.ReadAllText(file)
+        Click("moveDownToolStripMenuItem1")
+        Assert.Equal({"FlipIconWatched", "Refresh"}, Names)
         Click("exitWithoutSavingToolStripMenuItem")
         Assert.False(dialog.Visible)
-        Assert.Equal("", Configured())
+        Assert.Equal(saved, IO.File.ReadAllText(file))
+        Assert.Equal(file, Configured())
+        Using reopened As New Options()
+            reopened.Show()
+            Assert.Equal("Refresh", reopened.listView1.Items(0).SubItems(0).Text)
+        End Using
     End Sub
 
 End Class
