@@ -265,9 +265,11 @@ Public Class DateTool
             Try
                 ' A time after the date, as in "112/07/09 20:45:59", is formatted by parTimeFormat
                 ' and written after the Western date.
-                If InStr(Trim(pre_value), " ") > 0 Then
-                    time_value = " " & Format(CDate(Mid(Trim(pre_value), InStr(Trim(pre_value), " ") + 1)), IIf(parTimeFormat = TimeFormatType.Twelve, "hh:mm:ss", "HH:mm:ss"))
-                    pre_value = Left(Trim(pre_value), InStr(Trim(pre_value), " ") - 1)
+                Dim trimmed As String = Trim(pre_value)
+                Dim space_at As Integer = InStr(trimmed, " ")
+                If space_at > 0 Then
+                    time_value = " " & Format(CDate(Mid(trimmed, space_at + 1)), IIf(parTimeFormat = TimeFormatType.Twelve, "hh:mm:ss", "HH:mm:ss"))
+                    pre_value = Left(trimmed, space_at - 1)
                 End If
                 If pre_value.IndexOf("/") > 0 Then
                     date_part = pre_value.Split("/")
