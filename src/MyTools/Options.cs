@@ -97,7 +97,11 @@ namespace MyTools
 			{
 				XMLConfigFile = config.IconConfig;
 				message.Text = "MyTools Options: " + XMLConfigFile;
-				LoadIconsFromXMLPaths(XMLConfigFile, ref xmlDoc, false);
+				if(!LoadIconsFromXMLPaths(XMLConfigFile, ref xmlDoc, false))
+				{
+					message.ForeColor = Color.Red;
+					message.Text = "Error loading icon configuration: " + XMLConfigFile;
+				}
 			}
 
 			// The first item is selected so Edit and the move commands have a target.
@@ -554,7 +558,7 @@ namespace MyTools
 						// the BuildIconListItem call throws.
 						try
 						{
-							Bitmap licon = new Bitmap(LPath);
+							using(Bitmap licon = new Bitmap(LPath)) {}
 						}
 						catch
 						{
@@ -569,7 +573,7 @@ namespace MyTools
 						SPath = node.SelectSingleNode("SmallIconPath").InnerText;
 						try
 						{
-							System.Drawing.Bitmap sicon = new Bitmap(SPath);
+							using(System.Drawing.Bitmap sicon = new Bitmap(SPath)) {}
 						}
 						catch
 						{
@@ -642,7 +646,7 @@ namespace MyTools
 
 			try
 			{
-				// Field text is written as is, with no XML escaping applied here.
+				// Field text is escaped, so &, < and > read back as they were.
 				OutString("<?xml version=\"1.0\"?>\r\n", fs);
 				OutString("<!--MyTools Icon Configuration (c) 2009 TelbeTec-->\r\n", fs);
 				OutString("<Collection>\r\n", fs);
@@ -662,16 +666,16 @@ namespace MyTools
 					}
 
 					OutString("    <ID>" + listView1.Items[n].Tag.ToString() + "</ID>\r\n", fs);
-					OutString("    <Name>" + listView1.Items[n].SubItems[0].Text + "</Name>\r\n", fs);
-					OutString("    <Command>" + listView1.Items[n].SubItems[1].Text + "</Command>\r\n", fs);
-					OutString("    <Toolbar>" + listView1.Items[n].SubItems[2].Text + "</Toolbar>\r\n", fs);
-					OutString("    <Tooltip>" + listView1.Items[n].SubItems[7].Text + "</Tooltip>\r\n", fs);
-					OutString("    <LargeIconPath>" + listView1.Items[n].SubItems[3].Text + "</LargeIconPath>\r\n", fs);
-					OutString("    <SmallIconPath>" + listView1.Items[n].SubItems[4].Text + "</SmallIconPath>\r\n", fs);
+					OutString("    <Name>" + System.Security.SecurityElement.Escape(listView1.Items[n].SubItems[0].Text) + "</Name>\r\n", fs);
+					OutString("    <Command>" + System.Security.SecurityElement.Escape(listView1.Items[n].SubItems[1].Text) + "</Command>\r\n", fs);
+					OutString("    <Toolbar>" + System.Security.SecurityElement.Escape(listView1.Items[n].SubItems[2].Text) + "</Toolbar>\r\n", fs);
+					OutString("    <Tooltip>" + System.Security.SecurityElement.Escape(listView1.Items[n].SubItems[7].Text) + "</Tooltip>\r\n", fs);
+					OutString("    <LargeIconPath>" + System.Security.SecurityElement.Escape(listView1.Items[n].SubItems[3].Text) + "</LargeIconPath>\r\n", fs);
+					OutString("    <SmallIconPath>" + System.Security.SecurityElement.Escape(listView1.Items[n].SubItems[4].Text) + "</SmallIconPath>\r\n", fs);
 					if(((string)listView1.Items[n].SubItems[0].Tag).IndexOf("FlipIcon") == 0 | ((string)listView1.Items[n].SubItems[0].Tag).IndexOf("FlopIcon") == 0)
 					{
-						OutString("    <FlipTagValue>" + listView1.Items[n].SubItems[5].Text + "</FlipTagValue>\r\n", fs);
-						OutString("    <FlopTagValue>" + listView1.Items[n].SubItems[6].Text + "</FlopTagValue>\r\n", fs);
+						OutString("    <FlipTagValue>" + System.Security.SecurityElement.Escape(listView1.Items[n].SubItems[5].Text) + "</FlipTagValue>\r\n", fs);
+						OutString("    <FlopTagValue>" + System.Security.SecurityElement.Escape(listView1.Items[n].SubItems[6].Text) + "</FlopTagValue>\r\n", fs);
 					}
 					OutString("  </Icon>\r\n", fs);
 				}
@@ -998,9 +1002,8 @@ namespace MyTools
 				{
 					IconName = listView1.Items[listView1.SelectedIndices[0]].Name;
 					IconPath = listView1.Items[listView1.SelectedIndices[0]].SubItems[2].Text;
-					// RemoveByKey removes the first item whose Name matches. Its images stay in
-					// both image lists.
-					listView1.Items.RemoveByKey(IconName);
+					// The selected item is removed by its index. Its images stay in both image lists.
+					listView1.Items.RemoveAt(listView1.SelectedIndices[0]);
 
 					if(listView1.Items.Count > 0)
 					{

@@ -98,11 +98,13 @@ Public Class OptionsTests
         Assert.True(dialog.listView1.Items(0).Selected)
         Dim file As String = Path.Combine(folder, "set.xml")
         dialog.listView1.Items(1).SubItems(6).Text = "Not yet"
+        dialog.listView1.Items(0).SubItems(7).Text = "Reload & <go>"
         SaveTo(file)
         Using reopened As New Options()
             reopened.Show()
             Assert.Equal(2, reopened.listView1.Items.Count)
             Assert.Equal("Not yet", reopened.listView1.Items(1).SubItems(6).Text)
+            Assert.Equal("Reload & <go>", reopened.listView1.Items(0).SubItems(7).Text)
         End Using
         Assert.Equal(file, Configured())
         ' Bare names stand for the images of the dialog's own Icons folder.
@@ -204,6 +206,8 @@ Public Class OptionsTests
         dialog.listView1.Items(1).Selected = True
         ClickAndAnswer("deleteSelectedToolStripMenuItem", Sub(f) Press(f, "No"))
         Assert.Equal(2, dialog.listView1.Items.Count)
+        ' The selected icon goes, even when an earlier icon has the same name.
+        dialog.listView1.Items(1).Name = "Refresh"
         ClickAndAnswer("deleteSelectedToolStripMenuItem", Sub(f) Press(f, "Yes"))
         Assert.Equal({"Refresh"}, Names)
         Assert.True(dialog.listView1.Items(0).Selected)
