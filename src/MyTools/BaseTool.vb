@@ -33,7 +33,8 @@ Public Class BaseTool
                 ElseIf CDbl(tmpC_Year) < parYear Then
                     tmpRet = CStr(parYear) & "/01/01"
                 ElseIf CDbl(tmpC_Year) = parYear Then
-                    tmpRet = parDate
+                    ' The date keeps its month and day, under the ROC year.
+                    tmpRet = tmpC_Year & parDate.Substring(parDate.IndexOf("/"))
                 Else
                     tmpRet = ""
                 End If
@@ -143,74 +144,77 @@ Public Class BaseTool
             End If
         End If
 
-        ' With no stored counter, or on reset, the next number is the main table's maximum plus
-        ' one. If that table has no rows for the year, InitVal is used.
-        If IsDBNull(tmpObj) = True Or ReSetFlag = True Then
-            tmpObj2 = ToolsFun.MsDbFun.GetDbVal("SELECT Max(" & FieldName & ") FROM " & TableName & " WHERE " & YearFieldName & "=" & YearVal, Nothing, Conn, Transaction)
-            If IsDBNull(tmpObj2) Then
-                nItem = InitVal
-            Else
-                nItem = NumTool.GetAllNumFrmString(CStr(tmpObj2)) + 1
-            End If
-        Else
-            nItem = ToolsFun.StrFun.atoi(tmpObj) + 1
-        End If
-
-        '避免值小於初始值
-        If nItem < InitVal Then
-            nItem = InitVal
-        End If
-
-        ' ErrNum 1 means the row was missing or duplicated, or the side table was just created.
-        ' The row is read again; if a counter value is now there, the call recurses without reset
-        ' and builds on it. Otherwise one row holding nItem is inserted. ErrNum 2 (create failed)
-        ' inserts nothing, and insert errors are ignored while nItem is still returned.
-        If ErrNum <> 0 Then
-            Try
-                tmpRow = ToolsFun.MsDbFun.GetDbRow("SELECT Max(" & FieldName & ") as Val,count(*) as Cnt FROM " & IncTableName & " WHERE " & YearFieldName & "=" & YearVal, Nothing, Conn, Transaction)
-            Catch objErr As Exception
-                tmpRow = Nothing
-            End Try
-            If Not (tmpRow Is Nothing) AndAlso IsDBNull(tmpRow.Item("Val")) = False AndAlso IsDBNull(tmpRow.Item("Cnt")) = False AndAlso tmpRow.Item("Cnt") > 0 Then
-                nItem = GetDbTableYearInc(TableName, YearFieldName, YearVal, FieldName, InitVal, False, Conn, Transaction)
-            ElseIf ErrNum = 1 Then
-                Try
-                    ToolsFun.MsDbFun.GetDbVal("INSERT " & IncTableName & _
-                                            " (" & YearFieldName & "," & FieldName & ") VALUES (" & _
-                                            YearVal & "," & nItem & ")", Nothing, Conn, Transaction)
-                Catch objErr As Exception
-                End Try
-            End If
-        ElseIf ErrNum = 0 Then
-            If ReSetFlag = True AndAlso IsDBNull(tmpObj) = False Then
-                Try
-                    tmpObj2 = ToolsFun.MsDbFun.GetDbVal("SELECT Max(" & FieldName & ") " & _
-                                                  "FROM " & IncTableName & _
-                                                  " WHERE " & YearFieldName & "=" & YearVal, Nothing, Conn, Transaction)
-                Catch objErr As Exception
-                    tmpObj2 = System.DBNull.Value
-                End Try
-
-                '當大於自動號中的資料時，不抓主檔自動號，解決不回寫自動號對應表
-                If IsDBNull(tmpObj2) = False AndAlso (tmpObj = tmpObj2 Or nItem > tmpObj2) Then
-                    ToolsFun.MsDbFun.GetDbVal("UPDATE " & IncTableName & _
-                                    " SET " & FieldName & "=" & nItem & _
-                                    " WHERE " & YearFieldName & "=" & YearVal, Nothing, Conn, Transaction)
+        ' A connection opened here is closed on every way out, errors included.
+        Try
+            ' With no stored counter, or on reset, the next number is the main table's maximum plus
+            ' one. If that table has no rows for the year, InitVal is used.
+            If IsDBNull(tmpObj) = True Or ReSetFlag = True Then
+                tmpObj2 = ToolsFun.MsDbFun.GetDbVal("SELECT Max(" & FieldName & ") FROM " & TableName & " WHERE " & YearFieldName & "=" & YearVal, Nothing, Conn, Transaction)
+                If IsDBNull(tmpObj2) Then
+                    nItem = InitVal
                 Else
-                    nItem = GetDbTableYearInc(TableName, YearFieldName, YearVal, FieldName, InitVal, False, Conn, Transaction)
-
+                    nItem = NumTool.GetAllNumFrmString(CStr(tmpObj2)) + 1
                 End If
             Else
-                ToolsFun.MsDbFun.GetDbVal("UPDATE " & IncTableName & _
-                                    " SET " & FieldName & "=" & nItem & _
-                                    " WHERE " & YearFieldName & "=" & YearVal, Nothing, Conn, Transaction)
+                nItem = ToolsFun.StrFun.atoi(tmpObj) + 1
             End If
 
-        End If
+            '避免值小於初始值
+            If nItem < InitVal Then
+                nItem = InitVal
+            End If
 
-        If NewConnFlag = True Then
-            ToolsFun.MsDbFun.CloseConn(Conn)
-        End If
+            ' ErrNum 1 means the row was missing or duplicated, or the side table was just created.
+            ' The row is read again; if a counter value is now there, the call recurses without reset
+            ' and builds on it. Otherwise one row holding nItem is inserted. ErrNum 2 (create failed)
+            ' inserts nothing, and insert errors are ignored while nItem is still returned.
+            If ErrNum <> 0 Then
+                Try
+                    tmpRow = ToolsFun.MsDbFun.GetDbRow("SELECT Max(" & FieldName & ") as Val,count(*) as Cnt FROM " & IncTableName & " WHERE " & YearFieldName & "=" & YearVal, Nothing, Conn, Transaction)
+                Catch objErr As Exception
+                    tmpRow = Nothing
+                End Try
+                If Not (tmpRow Is Nothing) AndAlso IsDBNull(tmpRow.Item("Val")) = False AndAlso IsDBNull(tmpRow.Item("Cnt")) = False AndAlso tmpRow.Item("Cnt") > 0 Then
+                    nItem = GetDbTableYearInc(TableName, YearFieldName, YearVal, FieldName, InitVal, False, Conn, Transaction)
+                ElseIf ErrNum = 1 Then
+                    Try
+                        ToolsFun.MsDbFun.GetDbVal("INSERT " & IncTableName & _
+                                                " (" & YearFieldName & "," & FieldName & ") VALUES (" & _
+                                                YearVal & "," & nItem & ")", Nothing, Conn, Transaction)
+                    Catch objErr As Exception
+                    End Try
+                End If
+            ElseIf ErrNum = 0 Then
+                If ReSetFlag = True AndAlso IsDBNull(tmpObj) = False Then
+                    Try
+                        tmpObj2 = ToolsFun.MsDbFun.GetDbVal("SELECT Max(" & FieldName & ") " & _
+                                                      "FROM " & IncTableName & _
+                                                      " WHERE " & YearFieldName & "=" & YearVal, Nothing, Conn, Transaction)
+                    Catch objErr As Exception
+                        tmpObj2 = System.DBNull.Value
+                    End Try
+
+                    '當大於自動號中的資料時，不抓主檔自動號，解決不回寫自動號對應表
+                    If IsDBNull(tmpObj2) = False AndAlso (tmpObj = tmpObj2 Or nItem > tmpObj2) Then
+                        ToolsFun.MsDbFun.GetDbVal("UPDATE " & IncTableName & _
+                                        " SET " & FieldName & "=" & nItem & _
+                                        " WHERE " & YearFieldName & "=" & YearVal, Nothing, Conn, Transaction)
+                    Else
+                        nItem = GetDbTableYearInc(TableName, YearFieldName, YearVal, FieldName, InitVal, False, Conn, Transaction)
+
+                    End If
+                Else
+                    ToolsFun.MsDbFun.GetDbVal("UPDATE " & IncTableName & _
+                                        " SET " & FieldName & "=" & nItem & _
+                                        " WHERE " & YearFieldName & "=" & YearVal, Nothing, Conn, Transaction)
+                End If
+
+            End If
+        Finally
+            If NewConnFlag = True Then
+                ToolsFun.MsDbFun.CloseConn(Conn)
+            End If
+        End Try
         Return nItem
 
     End Function
@@ -252,6 +256,7 @@ Public Class BaseTool
             Return tmpRet
         Catch err As Exception
             ErrInfo = err.Message
+            RtnTxt.Close()
             Return ""
         End Try
 

@@ -13,11 +13,11 @@ Public Class ClassTool
 
         dt.Columns.Add(New DataColumn("PropertyName"))
         dt.Columns.Add(New DataColumn("PropertyValue"))
-        ' Builds one row for each public property that has a getter. A getter that throws stops
-        ' the whole listing.
+        ' Builds one row for each public property that has a getter and no index parameters. A
+        ' getter that throws stops the whole listing.
         For Each p As PropertyInfo In _
         parObj.GetType.GetProperties()
-            If p.CanRead = True Then
+            If p.CanRead = True AndAlso p.GetIndexParameters().Length = 0 Then
                 Dim rw As DataRow = dt.NewRow()
                 rw("PropertyName") = p.Name
                 rw("PropertyValue") = p.GetValue(parObj, Nothing)

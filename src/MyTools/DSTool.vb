@@ -19,9 +19,9 @@ Public Class DSTool
                     Dim typeName As String = .Columns(i).DataType.Name
                     If typeName = "String" Then
                         ' DBNull and an empty string both become "" here, so either one is written
-                        ' as the quoted text 'Null'.
+                        ' as SQL Null.
                         If .Rows(j)(i) & "" = "" Then  'DBNull.Value.ToString
-                            valuesection &= "'Null'"
+                            valuesection &= "Null"
                         Else
                             ' Single quotes are doubled, so it's becomes 'it''s'.
                             valuesection &= "'" & Replace(.Rows(j)(i) & "", "'", "''") & "'"
@@ -29,6 +29,12 @@ Public Class DSTool
                     Else
                         If .Rows(j)(i) & "" = "" Then  'DBNull.Value.ToString
                             valuesection &= "Null"
+                        ElseIf typeName = "DateTime" Then
+                            ' Dates are quoted in ISO 8601, which SQL Server reads the same under any
+                            ' language setting; Booleans are written as 1 and 0.
+                            valuesection &= "'" & CDate(.Rows(j)(i)).ToString("yyyy-MM-dd'T'HH:mm:ss.fff", Globalization.CultureInfo.InvariantCulture) & "'"
+                        ElseIf typeName = "Boolean" Then
+                            valuesection &= IIf(.Rows(j)(i), "1", "0")
                         Else
                             valuesection &= .Rows(j)(i)
                         End If
@@ -38,9 +44,9 @@ Public Class DSTool
                 textLine &= " Values ( "
                 textLine &= valuesection & " ) "
 
-                ' The check comes after the row is added, so the default 1000 stops the loop at
-                ' row index 1001 and 1002 statements are written.
-                If j > parMaxRecQty Then Exit For  '如果记录数超过1000笔，退出
+                ' The check comes after the row is added, so at most parMaxRecQty statements are
+                ' written.
+                If j + 1 >= parMaxRecQty Then Exit For  '如果记录数超过1000笔，退出
             Next j
         End With
 

@@ -337,9 +337,8 @@ Public Class DataTableTool
                 ' The row count before Add is the index the new row receives.
                 tlbscoll = dtjoin.Rows.Count
                 drJ = dtjoin.NewRow
-                ' The right row's first column goes to the output's first column; this carries the
-                ' key only when both tables hold it first.
-                drJ(0) = dr(0).ToString
+                ' The right row's key goes to the left key column.
+                drJ(LeftPrimaryColumn) = dr(RightPrimaryColumn).ToString
                 dtjoin.Rows.Add(drJ)
 
 

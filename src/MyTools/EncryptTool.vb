@@ -83,7 +83,7 @@ Public Class EncryptTool
     Dim md5Provider As MD5 = MD5.Create()
     Dim dataHashed() As Byte = md5Provider.ComputeHash(System.Text.Encoding.UTF8.GetBytes(strSource))
     For i As Integer = 0 To dataHashed.Length - 1
-      strResult += dataHashed(i).ToString("X")
+      strResult += dataHashed(i).ToString("X2")
     Next
     Return strResult
   End Function
@@ -191,7 +191,7 @@ Public Class EncryptTool
     Try
       Decode = Encoding.GetEncoding(code_type).GetString(bytes)
     Catch ex As Exception
-      Decode = code
+      Throw
     End Try
     Return Decode
   End Function

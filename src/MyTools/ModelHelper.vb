@@ -34,7 +34,7 @@ Public Class ModelHelper(Of T As {New})
     If IsDBNull(obj) Then
       obj = Nothing
     ElseIf obj IsNot Nothing Then
-      obj = Convert.ChangeType(obj, targetType)
+      obj = Convert.ChangeType(obj, If(Nullable.GetUnderlyingType(targetType), targetType))
     End If
     Return obj
   End Function

@@ -26,7 +26,7 @@ Public Class MyPrinterTool
         wshNetwork.SetDefaultPrinter(strDefaultPrinter)
       End If
     Catch ex As Exception
-      wshNetwork.SetDefaultPrinter(strDefaultPrinter)
+      If wshNetwork IsNot Nothing Then wshNetwork.SetDefaultPrinter(strDefaultPrinter)
       bolRtnValue = False
     Finally
       wshNetwork = Nothing
@@ -42,8 +42,9 @@ Public Class MyPrinterTool
   Private Sub SetDefaultPrinter(ByVal strPrinterName As String)
     Dim WordApp As Object
     WordApp = CreateObject("Word.Application")
-    WordApp.ActivePrinter = strPrinterName
+    ' Errors are passed over from here on, so the word processor always quits.
     On Error Resume Next
+    WordApp.ActivePrinter = strPrinterName
     WordApp.ActiveDocument.Close(False)
     WordApp.Quit()
     WordApp = Nothing

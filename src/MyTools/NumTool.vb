@@ -54,9 +54,9 @@ Public Class NumTool
             End If
         End If
 
-        ' Reached only when the result is empty (blank or non-numeric input); a numeric zero has
-        ' already been formatted by FormatNumber.
-        If FormatNumberVal = "" Then '空值處理
+        ' Reached when the result is empty (blank or non-numeric input), or when the value is zero
+        ' and zero is to show as a dash or as nothing.
+        If FormatNumberVal = "" OrElse (parZeroShowType <> ZeroShowType.Zero AndAlso Val(parValue & "") = 0) Then '空值處理
             Select Case parZeroShowType
                 Case ZeroShowType.Dash
                     FormatNumberVal = "-"
@@ -246,11 +246,11 @@ Public Class NumTool
     ''' <param name="parDenominator">分母</param>
     Public Shared Function GetIntVal(ByVal parNumerator As Integer, ByVal parDenominator As Double, Optional ByVal parRound As Boolean = True) As Integer
         Dim nRet As Integer
-        ' Rounds up when the division leaves a positive remainder: 7 and 2 give 3, then 4. A zero
-        ' denominator throws DivideByZeroException.
-        nRet = parNumerator \ Round(parDenominator)
+        ' With parRound, rounds up when the division leaves a positive remainder: 7 and 2 give 3,
+        ' then 4, and 7 and 2.5 give 2, then 3. A zero denominator throws OverflowException.
+        nRet = Fix(parNumerator / parDenominator)
 
-        If parNumerator Mod parDenominator > 0 Then
+        If parRound AndAlso parNumerator Mod parDenominator > 0 Then
             nRet = nRet + 1
         End If
         Return nRet

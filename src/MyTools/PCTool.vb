@@ -185,6 +185,7 @@ Public Class PCTool
             Next
         Catch Ex As Exception
             If Not Process_Tmp Is Nothing Then Process_Tmp.Dispose()
+            Throw
         End Try
     End Sub
 #End Region
@@ -217,6 +218,7 @@ Public Class PCTool
         ' block the child process.
         GetClientMacAddr = strProcessResult.StandardOutput.ReadToEnd
         strProcessResult.WaitForExit()
+        strProcessResult.Dispose()
         GetClientMacAddr = GetClientMacAddr.Replace(vbCr, "").Replace(vbLf, "").Replace(vbTab, "")
 
         Dim objRegex As Regex = New Regex("MAC[ ]{0,}Address[ ]{0,}=[ ]{0,}(?<key>((.)*?)) __MAC")

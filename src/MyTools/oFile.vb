@@ -44,17 +44,18 @@ Public Class oFile
 
     ''' <summary>
     ''' The path is everything before the last backslash, and the extension is the part after the
-    ''' first dot: C:\d\x.txt gives C:\d, x and txt. A name with no dot throws
+    ''' last dot: C:\d\x.v2.txt gives C:\d, x.v2 and txt. A name with no dot throws
     ''' IndexOutOfRangeException.
     ''' </summary>
     Public Sub New(ByVal thisFullFileName As String)
         Dim k = Split(thisFullFileName, "\")
         Dim fileNameAndExten = k(k.Length - 1)
 
-        Dim i = Split(fileNameAndExten, ".")
-        m_Exten = i(1)
-        m_FileName = Replace(fileNameAndExten, "." & m_Exten, "")
-        m_Path = Replace(thisFullFileName, "\" & fileNameAndExten, "")
+        ' The reversed name is split once, at its first dot, which is the name's last dot.
+        Dim i = Split(StrReverse(fileNameAndExten), ".", 2)
+        m_Exten = StrReverse(i(0))
+        m_FileName = StrReverse(i(1))
+        m_Path = String.Join("\", k, 0, k.Length - 1)
     End Sub
 
 End Class

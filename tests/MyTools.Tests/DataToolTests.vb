@@ -50,6 +50,9 @@ Public Class DataToolTests
         Assert.Equal(New Object() {"1", "one", "10"}, r.Rows(0).ItemArray)
         Assert.Equal("5", r.Rows(1)("Qty"))
         Assert.Equal(New Object() {"7", DBNull.Value, "70"}, r.Rows(2).ItemArray)
+        ' A right-only row keeps its key where neither key column comes first.
+        r = New DataTableTool().myJoinMethod(Table("A", "Name,Id", New Object() {"one", "1"}), Table("B", "Qty,Key", New Object() {"70", "7"}), "Id", "Key")
+        Assert.Equal(New Object() {DBNull.Value, "7", "70"}, r.Rows(1).ItemArray)
     End Sub
 
     Public Class Person
@@ -63,6 +66,10 @@ Public Class DataToolTests
         Assert.Equal(2, dt.Rows.Count)
         Assert.Equal("Ann", dt.Select("PropertyName='Name'")(0)("PropertyValue"))
         Assert.Equal("30", dt.Select("PropertyName='Age'")(0)("PropertyValue"))
+        ' An indexed property such as a list's Item is passed over.
+        dt = ClassTool.GetClassPropery(New List(Of Integer) From {1, 2})
+        Assert.Equal("2", dt.Select("PropertyName='Count'")(0)("PropertyValue"))
+        Assert.Empty(dt.Select("PropertyName='Item'"))
     End Sub
 
     <Fact>
@@ -74,9 +81,16 @@ Public Class DataToolTests
         Dim empty = ModelHelper(Of Person).ConvertModel(Table("P", "Name,Age:i", New Object() {DBNull.Value, DBNull.Value}).Rows(0))
         Assert.Null(empty.Name)
         Assert.Equal(0, empty.Age)
+        Dim score = Table("S", "Score:i", New Object() {5}, New Object() {DBNull.Value})
+        Assert.Equal(5, ModelHelper(Of Scored).ConvertModel(score.Rows(0)).Score)
+        Assert.Null(ModelHelper(Of Scored).ConvertModel(score.Rows(1)).Score)
         Dim missing = Table("P", "Name", New Object() {"Bob"})
         Assert.Throws(Of ArgumentException)(Function() ModelHelper(Of Person).ConvertModel(missing.Rows(0)))
     End Sub
+
+    Public Class Scored
+        Public Property Score As Integer?
+    End Class
 
     Public Class Named
         Public Property Name As String
@@ -98,9 +112,13 @@ Public Class DataToolTests
     Public Sub WriteTableDataToTxtFile_WritesInsertStatements()
         Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "mytools-ds-" & Guid.NewGuid().ToString("N"))
         Dim dt = Table("Items", "Name,Qty:i", New Object() {"it's", 2}, New Object() {DBNull.Value, DBNull.Value})
+        dt.Columns.Add("At", GetType(Date))
+        dt.Columns.Add("Ok", GetType(Boolean))
+        dt.Rows(0)("At") = #3/5/2024 2:30:00 PM#
+        dt.Rows(0)("Ok") = True
         DSTool.WriteTableDataToTxtFile(dt, "", "out", dir)
         Dim text As String = IO.File.ReadAllText(IO.Path.Combine(dir, "out.txt"))
-        Assert.Equal(" Insert Into Items ( Name,Qty )  Values ( 'it''s',2 ) ;" & vbCrLf & " Insert Into Items ( Name,Qty )  Values ( 'Null',Null ) ", text)
+        Assert.Equal(" Insert Into Items ( Name,Qty,At,Ok )  Values ( 'it''s',2,'2024-03-05T14:30:00.000',1 ) ;" & vbCrLf & " Insert Into Items ( Name,Qty,At,Ok )  Values ( Null,Null,Null,Null ) ", text)
         IO.Directory.Delete(dir, True)
     End Sub
 

@@ -4,6 +4,7 @@ Public Class DateToolTests
     Public Sub SetAccountDate_HoldsTheDateInsideTheYear()
         Assert.Equal("113/05/06", BaseTool.SetAccountDate(113, "113-05-06"))
         Assert.Equal("113/12/31", BaseTool.SetAccountDate(113, "2025/01/02"))
+        Assert.Equal("113/05/06", BaseTool.SetAccountDate(113, "2024/05/06"))
         Assert.Equal("113/01/01", BaseTool.SetAccountDate(113, "112.07.08"))
         Assert.Equal("2024/12/31", BaseTool.SetAccountDate(113, "114/01/02", False))
         Assert.Equal("", BaseTool.SetAccountDate(113, "1130506"))

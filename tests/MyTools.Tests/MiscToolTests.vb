@@ -55,6 +55,10 @@ Public Class MiscToolTests
         Assert.Equal("report", f.FileName)
         Assert.Equal("txt", f.Exten)
         Assert.Equal("C:\data\report.txt", f.FullFileName)
+        f = New oFile("C:\data\report.v2.txt")
+        Assert.Equal("report.v2", f.FileName)
+        Assert.Equal("txt", f.Exten)
+        Assert.Equal("C:\data\report.v2.txt", f.FullFileName)
         Assert.Throws(Of IndexOutOfRangeException)(Function() New oFile("C:\data\noext"))
     End Sub
 

@@ -8,6 +8,8 @@ Public Class NumToolTests
         Assert.Equal("-1234", NumTool.FormatNumberVal("-1234", , False))
         Assert.Equal("-", NumTool.FormatNumberVal(" ", , , , , NumTool.ZeroShowType.Dash))
         Assert.Equal("0", NumTool.FormatNumberVal(Nothing))
+        Assert.Equal("-", NumTool.FormatNumberVal("0", , , , , NumTool.ZeroShowType.Dash))
+        Assert.Equal("", NumTool.FormatNumberVal("0.00", , , , , NumTool.ZeroShowType.Empty))
     End Sub
 
     <Fact>
@@ -42,6 +44,7 @@ Public Class NumToolTests
     Public Sub DivisionRoundedUp_GcdAndLcm()
         Assert.Equal(4, NumTool.GetIntVal(7, 2))
         Assert.Equal(3, NumTool.GetIntVal(6, 2))
+        Assert.Equal(3, NumTool.GetIntVal(7, 2.5))
         Assert.Equal(6, NumTool.GreatestCommonDivisor(12, 18))
         Assert.Equal(1, NumTool.GreatestCommonDivisor(7, 5))
         Assert.Throws(Of DivideByZeroException)(Function() NumTool.GreatestCommonDivisor(3, 0))
