@@ -11,7 +11,7 @@ Public Class OtherTool
     Public Shared Sub DrawROCFlag()
         Dim imageScal As Integer = 2
         Dim canvasWidth = 164 * imageScal
-        Dim canvasHeight As Object = 110 * imageScal
+        Dim canvasHeight As Integer = 110 * imageScal
         Dim ROCBMP As System.Drawing.Bitmap = Nothing
         Dim g As System.Drawing.Graphics = Nothing
 
@@ -28,7 +28,7 @@ Public Class OtherTool
             Dim sunEdges = 96
             Dim sunPoints(sunEdges - 1) As System.Drawing.Point
             Dim theAngle As Single
-            Dim i, j As Object
+            Dim i, j As Integer
             ' Draw CIRCLE
             For i = 0 To sunEdges - 1
                 ' 96 equal steps around a full circle give a radius-10 disc centred at (41, 26).
