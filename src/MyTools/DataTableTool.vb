@@ -244,13 +244,13 @@ Public Class DataTableTool
     Public Function DataSetToArrayList(ByVal ColumnIndex As Integer, ByVal dataTable As DataTable) As ArrayList
 
 
-        Dim LMIEs As New ArrayList
+        Dim values As New ArrayList
         Dim DR As DataRow
         For Each DR In dataTable.Rows
-            LMIEs.Add(DR.Item(ColumnIndex))
+            values.Add(DR.Item(ColumnIndex))
         Next
 
-        Return LMIEs
+        Return values
     End Function
 
 
@@ -261,8 +261,8 @@ Public Class DataTableTool
 
         Dim strDSExpression As String
 
-        Dim tlbrcoll As Integer
-        Dim tlbscoll As Integer
+        Dim matchedRowIdx As Integer
+        Dim newRowIdx As Integer
         Dim infToTransfer(), infSToTransfer() As DataColumn
         Dim ljDs As New DataSet()
 
@@ -270,7 +270,7 @@ Public Class DataTableTool
         ljDs.Tables.Add(" ")
 
 
-        Dim dtInfIsHave As ArrayList, dtjoin As DataTable, drR() As DataRow, drJ As DataRow, dtColRs As DataColumn
+        Dim leftKeys As ArrayList, dtjoin As DataTable, drR() As DataRow, drJ As DataRow, dtColRs As DataColumn
         dtjoin = ljDs.Tables(0)
 
         ReDim infToTransfer(LeftTable.Columns.Count - 1) '  'gets number of columns in the dataset table
@@ -301,25 +301,23 @@ Public Class DataTableTool
         Next
 
 
-        dtInfIsHave = New ArrayList
-
         ' LeftPrimaryColumn must exist in LeftTable, otherwise Columns returns Nothing and Ordinal
         ' throws.
-        dtInfIsHave = DataSetToArrayList(LeftTable.Columns(LeftPrimaryColumn).Ordinal, LeftTable)
+        leftKeys = DataSetToArrayList(LeftTable.Columns(LeftPrimaryColumn).Ordinal, LeftTable)
 
 
         For Each dr As DataRow In RightTable.Rows
 
             ' Contains uses object equality, so both key columns must hold the same type; a boxed
             ' Int32 5 does not equal an Int64 5.
-            If dtInfIsHave.Contains(dr(RightPrimaryColumn)) Then
+            If leftKeys.Contains(dr(RightPrimaryColumn)) Then
 
                 ' Quotes are doubled so key text containing ' stays a valid filter literal. Only
                 ' the first matching row is updated, and later right rows with the same key
                 ' overwrite it.
                 strDSExpression = "[" & dtjoin.Columns(LeftPrimaryColumn).ColumnName & "]='" & dr(RightPrimaryColumn).ToString.Replace("'", "''") & "'"
                 drR = dtjoin.Select(strDSExpression)
-                tlbrcoll = dtjoin.Rows.IndexOf(drR(0))
+                matchedRowIdx = dtjoin.Rows.IndexOf(drR(0))
 
                 For Each dtColRs In RightTable.Columns
 
@@ -327,7 +325,7 @@ Public Class DataTableTool
                     ' value overwrites the left one.
                     If dtColRs.ColumnName <> RightPrimaryColumn Then
 
-                        dtjoin.Rows(tlbrcoll).Item(dtColRs.ColumnName.ToString.Trim) = dr(dtColRs.ColumnName.ToString.Trim).ToString
+                        dtjoin.Rows(matchedRowIdx).Item(dtColRs.ColumnName.ToString.Trim) = dr(dtColRs.ColumnName.ToString.Trim).ToString
 
                     End If
                 Next
@@ -335,7 +333,7 @@ Public Class DataTableTool
             Else
 
                 ' The row count before Add is the index the new row receives.
-                tlbscoll = dtjoin.Rows.Count
+                newRowIdx = dtjoin.Rows.Count
                 drJ = dtjoin.NewRow
                 ' The right row's key goes to the left key column.
                 drJ(LeftPrimaryColumn) = dr(RightPrimaryColumn).ToString
@@ -345,7 +343,7 @@ Public Class DataTableTool
                 For Each dtColRs In RightTable.Columns
                     If dtColRs.ColumnName <> RightPrimaryColumn Then
 
-                        dtjoin.Rows(tlbscoll).Item(dtColRs.ColumnName.ToString.Trim) = dr(dtColRs.ColumnName.ToString.Trim).ToString
+                        dtjoin.Rows(newRowIdx).Item(dtColRs.ColumnName.ToString.Trim) = dr(dtColRs.ColumnName.ToString.Trim).ToString
 
                     End If
                 Next
