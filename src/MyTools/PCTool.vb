@@ -53,7 +53,7 @@ Public Class PCTool
 
             Dim objDirInfo As DirectoryInfo = New DirectoryInfo(parDirPath)
 
-            Dim NoDirectory As Boolean = False
+            Dim HasDirectory As Boolean = False
 
             ' Files at this level are listed before any subfolder names, so folders always follow
             ' the files of their parent.
@@ -64,9 +64,9 @@ Public Class PCTool
 
                     strTXT = strTXT & parEmptyTxt & fsInfo.Name & parSplitFlag
                 Else
-                    ' NoDirectory is set when at least one subfolder exists. It only decides
-                    ' whether the folder pass below runs.
-                    NoDirectory = True
+                    ' Set when at least one subfolder exists. It only decides whether the folder
+                    ' pass below runs.
+                    HasDirectory = True
 
                 End If
 
@@ -74,9 +74,9 @@ Public Class PCTool
 
             ' With parMaxLevel 0, subfolders are never listed, not even by name.
             If parMaxLevel > 0 Then
-                If NoDirectory = True Then
+                If HasDirectory = True Then
 
-                    NoDirectory = False
+                    HasDirectory = False
 
                     ' The same folder and level are passed on, so its subfolder names get the same
                     ' indent as its files. With parMaxLevel 2, files at levels 0, 1 and 2 are
@@ -205,7 +205,7 @@ Public Class PCTool
         Dim psi As New System.Diagnostics.ProcessStartInfo
         '此 Process 類提供了一種訪問系統上運行的進程的方法。
         '用來啟動和停止系統進程
-        Dim strProcessResult As Process = New Process
+        Dim nbtstat As Process
         '正規表達式取內容
         '-A 後面可以跟IP 也可以跟機器名nbtstat   -A 192.168.1.9
         psi.FileName = "nbtstat" ' 獲取或設置要啟動的進程的應用程序或文檔。
@@ -213,12 +213,12 @@ Public Class PCTool
         psi.RedirectStandardOutput = True
         psi.Arguments = "-A " + parIP 'IP地址 
         psi.UseShellExecute = False
-        strProcessResult = Process.Start(psi)
+        nbtstat = Process.Start(psi)
         ' Standard output is read to the end before WaitForExit, so a full output pipe cannot
         ' block the child process.
-        GetClientMacAddr = strProcessResult.StandardOutput.ReadToEnd
-        strProcessResult.WaitForExit()
-        strProcessResult.Dispose()
+        GetClientMacAddr = nbtstat.StandardOutput.ReadToEnd
+        nbtstat.WaitForExit()
+        nbtstat.Dispose()
         GetClientMacAddr = GetClientMacAddr.Replace(vbCr, "").Replace(vbLf, "").Replace(vbTab, "")
 
         Dim objRegex As Regex = New Regex("MAC[ ]{0,}Address[ ]{0,}=[ ]{0,}(?<key>((.)*?)) __MAC")
@@ -270,7 +270,7 @@ Public Class PCTool
     ''' <param name="parFileDir">檔案目錄,不寫的話默認為相對網路程序正確路徑</param>
     Public Shared Sub WriteToFile(ByVal parText As String, ByVal parFileName As String, Optional ByVal parFileDir As String = Nothing)
         Try
-            Dim strFile As Object
+            Dim writer As StreamWriter
             Try
                 ' Comparing with Nothing treats an empty string the same as Nothing, so "" also
                 ' falls through to the web path.
@@ -293,10 +293,10 @@ Public Class PCTool
 
                 ' ".txt" is always appended, so "log" becomes "log.txt". False overwrites any
                 ' existing file, and Encoding.Default is the system ANSI code page.
-                strFile = New System.IO.StreamWriter(parFileDir & parFileName & ".txt", False, System.Text.Encoding.Default)
-                strFile.Write(parText)
-                strFile.Close()
-                strFile = Nothing
+                writer = New System.IO.StreamWriter(parFileDir & parFileName & ".txt", False, System.Text.Encoding.Default)
+                writer.Write(parText)
+                writer.Close()
+                writer = Nothing
             Catch ex As Exception
                 Throw ex
             End Try
