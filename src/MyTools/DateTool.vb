@@ -56,10 +56,10 @@ Public Class DateTool
             Select Case parTimeFormatType
                 Case TimeFormatType.Twelve
                     ' "hh" has no AM/PM marker, so morning and afternoon hours print the same.
-                    s_time = CStr(Format(CDate(parDateTime), "hh:mm:ss"))
+                    s_time = Format(CDate(parDateTime), "hh:mm:ss")
 
                 Case Else
-                    s_time = CStr(Format(CDate(parDateTime), "HH:mm:ss"))
+                    s_time = Format(CDate(parDateTime), "HH:mm:ss")
 
             End Select
             ' The colons give way to the chosen separator; ChtChar writes 時, 分 and 秒 after the parts.
@@ -165,10 +165,10 @@ Public Class DateTool
                 Select Case parTimeFormat
                     Case TimeFormatType.Twelve
                         ' "hh" has no AM/PM marker, so 02:00 and 14:00 both read "02:00:00".
-                        pre_value2 = CStr(Format(CDate(parDate), "hh:mm:ss"))
+                        pre_value2 = Format(CDate(parDate), "hh:mm:ss")
 
                     Case TimeFormatType.TwentyFour
-                        pre_value2 = CStr(Format(CDate(parDate), "HH:mm:ss"))
+                        pre_value2 = Format(CDate(parDate), "HH:mm:ss")
 
                     Case Else
                         pre_value2 = ""
@@ -450,7 +450,7 @@ Public Class DateTool
         End If
     End Function
 
-    Private Shared Function ChkTimeFormatType(ByVal parTimeFormatType As TimeFormatType) As DateFormatType
+    Private Shared Function ChkTimeFormatType(ByVal parTimeFormatType As TimeFormatType) As TimeFormatType
         Dim a_TmpVal As Integer
         If parTimeFormatType = TimeFormatType.DefaultFormat Then
             a_TmpVal = Val(ConfigTool.GetAppSettingVal("TimeFormatType", ConfigTool.ConfigType.WebConfig) & "")
