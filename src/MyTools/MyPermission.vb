@@ -14,10 +14,10 @@ Public Class MyPermission
     End Get
     Set(ByVal value As Permissions)
       Me._permission = value
-      Me.IsCreatable = CType(IIf((value And Permissions.Create) = Permissions.Create, True, False), Boolean)
-      Me.IsReadable = CType(IIf((value And Permissions.Read) = Permissions.Read, True, False), Boolean)
-      Me.IsUpdatable = CType(IIf((value And Permissions.Update) = Permissions.Update, True, False), Boolean)
-      Me.IsDeletable = CType(IIf((value And Permissions.Delete) = Permissions.Delete, True, False), Boolean)
+      Me.IsCreatable = (value And Permissions.Create) = Permissions.Create
+      Me.IsReadable = (value And Permissions.Read) = Permissions.Read
+      Me.IsUpdatable = (value And Permissions.Update) = Permissions.Update
+      Me.IsDeletable = (value And Permissions.Delete) = Permissions.Delete
     End Set
   End Property
 
