@@ -125,7 +125,7 @@ Public Class BaseTool
         ' InitVal -99 with ReSetFlag only clears this year's counter to NULL and returns the
         ' previous stored value, or -1 if there was none. If the clear fails it returns -2 minus
         ' ErrNum, giving -2, -3 or -4.
-        If ReSetFlag AndAlso InitVal = -99 = True Then
+        If ReSetFlag AndAlso InitVal = -99 Then
             Try
                 ToolsFun.MsDbFun.GetDbVal("UPDATE " & IncTableName & " SET " & FieldName & "=NULL WHERE " & YearFieldName & "=" & YearVal, Nothing, Conn, Transaction)
             Catch objErr As Exception
