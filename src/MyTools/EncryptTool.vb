@@ -242,7 +242,6 @@ Public Class EncryptTool
 
     Dim csDecrypt As New System.Security.Cryptography.CryptoStream(msDecrypt, decryptor, System.Security.Cryptography.CryptoStreamMode.Write)
 
-    csDecrypt = New CryptoStream(msDecrypt, decryptor, CryptoStreamMode.Write)
     csDecrypt.Write(decryBytes, 0, decryBytes.Length)
     csDecrypt.Flush()
     csDecrypt.Close()
