@@ -48,14 +48,14 @@ Public Class oFile
     ''' IndexOutOfRangeException.
     ''' </summary>
     Public Sub New(ByVal thisFullFileName As String)
-        Dim k = Split(thisFullFileName, "\")
-        Dim fileNameAndExten = k(k.Length - 1)
+        Dim pathParts = Split(thisFullFileName, "\")
+        Dim fileNameAndExten = pathParts(pathParts.Length - 1)
 
         ' The reversed name is split once, at its first dot, which is the name's last dot.
-        Dim i = Split(StrReverse(fileNameAndExten), ".", 2)
-        m_Exten = StrReverse(i(0))
-        m_FileName = StrReverse(i(1))
-        m_Path = String.Join("\", k, 0, k.Length - 1)
+        Dim reversedParts = Split(StrReverse(fileNameAndExten), ".", 2)
+        m_Exten = StrReverse(reversedParts(0))
+        m_FileName = StrReverse(reversedParts(1))
+        m_Path = String.Join("\", pathParts, 0, pathParts.Length - 1)
     End Sub
 
 End Class
