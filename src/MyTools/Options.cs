@@ -621,9 +621,8 @@ namespace MyTools
 		/// </summary>
 		private void OutString(string text, FileStream fs)
 		{
-			byte[] utf8 = new byte[text.Length];
 			UTF8Encoding utfc = new UTF8Encoding();
-			utf8 = utfc.GetBytes(text);
+			byte[] utf8 = utfc.GetBytes(text);
 			fs.Write(utf8, 0, utf8.Length);
 			fs.Flush();
 		}
@@ -992,7 +991,6 @@ namespace MyTools
 
 		private void deleteSelectedToolStripMenuItem_Click(object sender, System.EventArgs e)
 		{
-			string IconName, IconPath;
 			DialogResult OnOK;
 
 			if(listView1.SelectedIndices.Count > 0)
@@ -1000,8 +998,6 @@ namespace MyTools
 				OnOK = System.Windows.Forms.MessageBox.Show("Are You Sure?", "Confirmation", System.Windows.Forms.MessageBoxButtons.YesNo);
 				if(OnOK == DialogResult.Yes)
 				{
-					IconName = listView1.Items[listView1.SelectedIndices[0]].Name;
-					IconPath = listView1.Items[listView1.SelectedIndices[0]].SubItems[2].Text;
 					// The selected item is removed by its index. Its images stay in both image lists.
 					listView1.Items.RemoveAt(listView1.SelectedIndices[0]);
 
@@ -1021,15 +1017,13 @@ namespace MyTools
 				{
 					if(listView1.SelectedIndices[0] != 0)		// And we are Not at the top
 					{
-						ListViewItem MyVar = new ListViewItem();	// build a temp item
-
 						// Removes the item above the selection and reinserts it below. After
 						// Remove the selected index drops by one, so +1 places it after the
 						// selection. Example: selected 3, item 2 removed, selection now 2, item
 						// inserted at 3. The selected item ends one row higher and stays selected.
-						MyVar = listView1.Items[listView1.SelectedIndices[0]-1];
-						listView1.Items.Remove(MyVar);
-						listView1.Items.Insert(listView1.SelectedIndices[0]+1, MyVar);
+						ListViewItem above = listView1.Items[listView1.SelectedIndices[0]-1];
+						listView1.Items.Remove(above);
+						listView1.Items.Insert(listView1.SelectedIndices[0]+1, above);
 					}
 				}
 			}
@@ -1043,14 +1037,12 @@ namespace MyTools
 				{
 					if(listView1.SelectedIndices[0] < listView1.Items.Count-1)
 					{
-						ListViewItem MyVar = new ListViewItem();
-
 						// Removes the item below and inserts it at the selected index. Example:
 						// selected 3, item 4 removed and inserted at 3, which pushes the selection
 						// down to 4.
-						MyVar = listView1.Items[listView1.SelectedIndices[0]+1];
-						listView1.Items.Remove(MyVar);
-						listView1.Items.Insert(listView1.SelectedIndices[0], MyVar);
+						ListViewItem below = listView1.Items[listView1.SelectedIndices[0]+1];
+						listView1.Items.Remove(below);
+						listView1.Items.Insert(listView1.SelectedIndices[0], below);
 					}
 				}
 			}
