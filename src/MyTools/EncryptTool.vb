@@ -188,11 +188,7 @@ Public Class EncryptTool
   Public Function DecodeBase64(ByVal code_type As String, ByVal code As String) As String
     Dim Decode As String = ""
     Dim bytes As Byte() = Convert.FromBase64String(code)
-    Try
-      Decode = Encoding.GetEncoding(code_type).GetString(bytes)
-    Catch ex As Exception
-      Throw
-    End Try
+    Decode = Encoding.GetEncoding(code_type).GetString(bytes)
     Return Decode
   End Function
 
