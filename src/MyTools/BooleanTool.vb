@@ -5,10 +5,7 @@ Public Class BooleanTool
         If parVal = True Then
             Return "1"
         End If
-        If parVal = False Then
-            Return "2"
-        End If
-        Return ""
+        Return "2"
     End Function
 
 
